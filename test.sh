@@ -1,5 +1,6 @@
 #!/usr/bin/env bash
-# Builds src, stubs and tests and runs the tests.
+# Sets up the local database, then builds src, stubs and tests and runs the tests.
 set -euo pipefail
 cd "$(dirname "$0")"
+bash db/setup.sh
 dotnet test tests/Lordaren.Tests

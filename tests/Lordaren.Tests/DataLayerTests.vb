@@ -1,0 +1,77 @@
+Imports GallaTor.FastSerializer
+Imports Lordaren.Core.Data
+Imports Lordaren.Data
+Imports Lordaren.Progs.Objets.Security
+
+<Collection("Database")>
+Public Class DataLayerTests
+
+    <Fact>
+    Public Sub NewInstance_OneCachedWorkerPerDatabase()
+        Dim ede = NewEdeDataWorker.NewInstance()
+        Assert.Same(ede, NewLordarenDataWorker.NewInstance(LordarenDatabases.EdeNew))
+        Assert.Equal(LordarenDatabases.EdeNew, ede.DbId)
+        Assert.NotSame(ede, NewInterServicesDataWorker.NewInstance())
+        Assert.Equal("EdeNew", ede.DatabaseName)
+        Assert.Equal(LocalDbSettingsStore.Port, ede.ServerPort)
+    End Sub
+
+    <Fact>
+    Public Sub DataCheckers_PassAtTheirExpectedVersion()
+        Assert.True(New NewEdeDataChecker().IsDatabaseVersionValid())
+        Assert.True(New NewInterServicesDataChecker().IsDatabaseVersionValid())
+        Assert.True(New NewElevageDataChecker().IsDatabaseVersionValid())
+        Assert.True(New NewInfraElevageDataChecker().IsDatabaseVersionValid())
+        Assert.True(New NewArsoeIpgDataChecker().IsDatabaseVersionValid())
+        Assert.True(New NewArsoeIpg2DataChecker().IsDatabaseVersionValid())
+        Assert.True(New NewArsoePerfDataChecker().IsDatabaseVersionValid())
+        Assert.True(New NewArsoeCpbDataChecker().IsDatabaseVersionValid())
+    End Sub
+
+    <Fact>
+    Public Sub DataChecker_FailsAtAnotherVersion()
+        Using connection As New MySqlConnector.MySqlConnection($"Server={LocalDbSettingsStore.Host};Port={LocalDbSettingsStore.Port};User ID=lordaren;Password=lordaren")
+            connection.Open()
+            Dim cmd As New MySqlConnector.MySqlCommand("UPDATE sqlserver.extended_properties SET value = '40' WHERE database_name = 'EdeNew' AND name = 'DB_Version'", connection)
+            cmd.ExecuteNonQuery()
+            Try
+                Assert.False(New NewEdeDataChecker().IsDatabaseVersionValid())
+            Finally
+                cmd.CommandText = "UPDATE sqlserver.extended_properties SET value = '41' WHERE database_name = 'EdeNew' AND name = 'DB_Version'"
+                cmd.ExecuteNonQuery()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Applications_ByCodeAndId_ExistenceListAndUse()
+        Dim app = LordarenApplication.GetApplication("GESTIPG")
+        Assert.Equal(1, app.IdApplication)
+        Assert.Equal("Gestion IPG", app.Nom)
+        Assert.Equal("FACT", LordarenApplication.GetApplication(2).CodeApplication)
+        Assert.Null(LordarenApplication.GetApplication("INCONNUE"))
+        Assert.Null(LordarenApplication.GetApplication(99))
+        Assert.True(LordarenApplication.ApplicationExists("FACT"))
+        Assert.False(LordarenApplication.ApplicationExists(99))
+        Assert.Equal(3, LordarenApplicationCollection.Load().Count)
+        Assert.True(LordarenApplication.IsUsed(app))
+        Assert.True(LordarenApplication.GetApplication(2).EstUtilise)
+        Assert.False(LordarenApplication.IsUsed(LordarenApplication.GetApplication("VIDE")))
+    End Sub
+
+    <Fact>
+    Public Sub Application_SerializedReadsBackEqual()
+        Dim app = LordarenApplication.GetApplication(1)
+        Using stream As New IO.MemoryStream()
+            Call New SerializationWriter(stream).WriteObject(app)
+            stream.Position = 0
+            Dim copy = DirectCast(New SerializationReader(stream).ReadObject(), LordarenApplication)
+            Assert.Equal(app.IdApplication, copy.IdApplication)
+            Assert.Equal(app.Nom, copy.Nom)
+            Assert.Equal(app.CodeApplication, copy.CodeApplication)
+            Assert.True(copy.Reload())
+            Assert.Equal("Gestion IPG", copy.Nom)
+        End Using
+    End Sub
+
+End Class
