@@ -1,5 +1,6 @@
 ' Stand-in for the framework's GallaTor.UI.Core.UserMessage dialogs. The library has no UI: each
-' message is written to standard error, and nothing waits for an answer.
+' message is written to standard error, and nothing waits for an answer: a question is answered
+' as by a user who accepts nothing.
 Namespace GallaTor.UI.Core
     Public NotInheritable Class UserMessage
 
@@ -17,6 +18,11 @@ Namespace GallaTor.UI.Core
         Public Shared Sub MessageCritical(title As String, text As String)
             Console.Error.WriteLine("[Critical] " & title & ": " & text)
         End Sub
+
+        Public Shared Function MessageQuestion(title As String, text As String) As Boolean
+            Console.Error.WriteLine("[Question] " & title & ": " & text)
+            Return False
+        End Function
 
     End Class
 End Namespace
