@@ -7,12 +7,10 @@ Imports Lordaren.InterServices.Objets
 Imports Lordaren.Core.Entities
 Imports Lordaren.Core.Data
 Imports Lordaren.Data
-Imports CCalnovel
-Imports CCalnovel.Objets.Core
-Imports CCalnovel.Objets.Interfaces
-Imports CCalnovel.FastSerializer
-Imports CCalnovel.Data
-Imports CCalnovel.TimeDateHelpers
+Imports GallaTor.Objets.Core
+Imports GallaTor.FastSerializer
+Imports GallaTor.Data
+Imports GallaTor.TimeDateHelpers
 Imports Microsoft.Data.SqlClient
 
 Namespace Octagri.Objets
@@ -22,7 +20,7 @@ Namespace Octagri.Objets
     ''' </summary>
     <System.Serializable()>
     Public NotInheritable Class LieuGeographique
-        Inherits CCalnovel.Objets.Core.DataEntity
+        Inherits GallaTor.Objets.Core.DataEntity
         Implements IOctagriUpdateInfo
 
 #Region "Membres"

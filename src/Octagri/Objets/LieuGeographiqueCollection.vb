@@ -6,10 +6,8 @@ Imports Lordaren.Octagri.Tools
 Imports Lordaren.InterServices.Objets
 Imports Lordaren.Data
 Imports Lordaren.Core.Data
-Imports CCalnovel
-Imports CCalnovel.Data
-Imports CCalnovel.Objets.Core
-Imports CCalnovel.Infos.DataConnections
+Imports GallaTor.Data
+Imports GallaTor.Objets.Core
 Imports Microsoft.Data.SqlClient
 
 Namespace Octagri.Objets
