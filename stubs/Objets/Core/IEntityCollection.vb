@@ -1,0 +1,7 @@
+' Stand-in for the framework's GallaTor.Objets.Core.IEntityCollection: a collection of entities
+' that an edition screen shows. Used as a type only.
+Namespace GallaTor.Objets.Core
+    Public Interface IEntityCollection
+        Inherits IEnumerable
+    End Interface
+End Namespace
