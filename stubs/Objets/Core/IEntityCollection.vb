@@ -2,6 +2,5 @@
 ' that an edition screen shows. Used as a type only.
 Namespace GallaTor.Objets.Core
     Public Interface IEntityCollection
-        Inherits IEnumerable
     End Interface
 End Namespace
