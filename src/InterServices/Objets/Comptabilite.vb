@@ -438,7 +438,8 @@ Public NotInheritable Class Comptabilite : Inherits NewInterServicesUpdatableDat
 
         If _DicLastSync Is Nothing Then _DicLastSync = New LastSyncDictionary
         Dim sync As SyncInfo = Nothing
-        If _DicLastSync.TryGetValue(cdLogiciel, sync) Then Return sync
+        Dim key = "{0}-{1}".ToFormatInvariant(Me.IdComptabilite, cdLogiciel)
+        If _DicLastSync.TryGetValue(key, sync) Then Return sync
 
         Dim dr = Data.NewInterServicesDataWorker.NewInstance.GetDataRow( _
                 CommandType.StoredProcedure, "dbo.sp_get_REF_COMPTABILITE_SYNC", _
@@ -452,7 +453,7 @@ Public NotInheritable Class Comptabilite : Inherits NewInterServicesUpdatableDat
             sync = New SyncInfo With {.DateLastSync = CDate(dr("DtLastSync")), _
                                       .UserLastSync = dr("UserLastSync").ToString}
         End If
-        _DicLastSync.Add(cdLogiciel, sync)
+        _DicLastSync.Add(key, sync)
         Return sync
 
     End Function

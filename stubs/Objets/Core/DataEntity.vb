@@ -10,7 +10,7 @@ Namespace GallaTor.Objets.Core
         Inherits BaseEntity
 
         Private _DatabasePrimaryKeyValue As Object
-        Private _DataState As DataState = DataState.Added
+        Private _DataState As DataState ' Added (0) until filled; no initializer, so a deserialized state stays
         Private _IsAllowedAffichage As Boolean = True
         Private _IsAllowedAjout As Boolean = True
         Private _IsAllowedModification As Boolean = True
