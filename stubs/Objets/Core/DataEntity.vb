@@ -10,13 +10,15 @@ Namespace GallaTor.Objets.Core
         Inherits BaseEntity
 
         Private _DatabasePrimaryKeyValue As Object
-        Private _DataState As DataState ' Added (0) until filled; no initializer, so a deserialized state stays
-        Private _IsAllowedAffichage As Boolean = True
-        Private _IsAllowedAjout As Boolean = True
-        Private _IsAllowedModification As Boolean = True
-        Private _IsAllowedSuppression As Boolean = True
+        ' No field initializers: they would run after the deserialization constructor has read the fields.
+        Private _DataState As DataState
+        Private _IsAllowedAffichage As Boolean
+        Private _IsAllowedAjout As Boolean
+        Private _IsAllowedModification As Boolean
+        Private _IsAllowedSuppression As Boolean
 
         Protected Sub New()
+            AllowAll()
         End Sub
 
         Protected Sub New(dRow As DataRow, rowPosition As Integer)
@@ -25,6 +27,7 @@ Namespace GallaTor.Objets.Core
 
         ''' <summary>With bNoDatastateChangeToPersistant the entity is filled but keeps its state.</summary>
         Protected Sub New(dRow As DataRow, rowPosition As Integer, bNoDatastateChangeToPersistant As Boolean)
+            AllowAll()
             FillEntityFromDataRow(dRow, rowPosition)
             If Not bNoDatastateChangeToPersistant Then _DataState = DataState.Persistant
         End Sub
@@ -100,6 +103,13 @@ Namespace GallaTor.Objets.Core
         End Property
 
 #Region "Permissions"
+        Private Sub AllowAll()
+            _IsAllowedAffichage = True
+            _IsAllowedAjout = True
+            _IsAllowedModification = True
+            _IsAllowedSuppression = True
+        End Sub
+
         Public ReadOnly Property IsAllowedAffichage As Boolean
             Get
                 Return _IsAllowedAffichage
