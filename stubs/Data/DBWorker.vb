@@ -52,23 +52,30 @@ Namespace GallaTor.Data
         ''' <summary>Runs the command and returns its rows; Nothing when it fails.</summary>
         Public Function GetDataTable(handler As EventHandler(Of DataProcessingEventArgs), commandType As CommandType, commandText As String, ParamArray parameters As DbParameter()) As DataTable
             Notify(handler, New DataProcessingEventArgs(commandText, 0, 0))
-            Dim table As New DataTable()
+            Dim table As DataTable
             Try
-                Using connection = OpenConnection(), cmd = CreateCommand(connection, commandType, commandText, parameters), reader = cmd.ExecuteReader()
-                    For i = 0 To reader.FieldCount - 1
-                        table.Columns.Add(reader.GetName(i), reader.GetFieldType(i))
-                    Next
-                    While reader.Read()
-                        Dim values(reader.FieldCount - 1) As Object
-                        reader.GetValues(values)
-                        table.Rows.Add(values)
-                    End While
-                End Using
+                table = QueryTable(commandType, commandText, parameters)
             Catch ex As DbException
                 UserMessage.MessageException(ex)
                 Return Nothing
             End Try
             Notify(handler, New DataProcessingEventArgs(commandText, table.Rows.Count, table.Rows.Count))
+            Return table
+        End Function
+
+        ''' <summary>Runs the query on the worker's connection and reads its rows into a table.</summary>
+        Protected Overridable Function QueryTable(commandType As CommandType, commandText As String, parameters As DbParameter()) As DataTable
+            Dim table As New DataTable()
+            Using connection = OpenConnection(), cmd = CreateCommand(connection, commandType, commandText, parameters), reader = cmd.ExecuteReader()
+                For i = 0 To reader.FieldCount - 1
+                    table.Columns.Add(reader.GetName(i), reader.GetFieldType(i))
+                Next
+                While reader.Read()
+                    Dim values(reader.FieldCount - 1) As Object
+                    reader.GetValues(values)
+                    table.Rows.Add(values)
+                End While
+            End Using
             Return table
         End Function
 

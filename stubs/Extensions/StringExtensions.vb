@@ -10,5 +10,10 @@ Namespace GallaTor.Extensions
             Return String.Format(CultureInfo.InvariantCulture, format, args)
         End Function
 
+        <Extension()>
+        Public Function ToCustomString(value As Integer, format As String) As String
+            Return value.ToString(format, CultureInfo.InvariantCulture)
+        End Function
+
     End Module
 End Namespace

@@ -31,6 +31,7 @@ Public Class DatabaseFixture
     Public Sub New()
         Dim services As New ServiceCollection()
         services.AddSingleton(Of IDbSettingsStore, LocalDbSettingsStore)()
+        services.AddSingleton(Of Lordaren.InterServices.Objets.ITiersLoader, TiersLoaderDeTest)()
         Dim provider = services.BuildServiceProvider()
         NewLordarenDataWorker.ConnectDIHost(provider)
         LegacyAppContext.Services = provider

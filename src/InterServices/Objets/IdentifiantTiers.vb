@@ -109,7 +109,7 @@ Namespace InterServices.Objets
         End Function
 
         Public Overrides Function ToString() As String
-            Return Me.EnteteNumero.Trim() & Me.Numero.Trim()
+            Return Me.EnteteNumero.Trim() & Me.NumeroSansEntete.Trim()
         End Function
 
 #End Region
@@ -156,7 +156,7 @@ Namespace InterServices.Objets
 #Region " Copie de l'objet "
 
         Public Function Copy() As IdentifiantTiers Implements ICopyable(Of IdentifiantTiers).Copy
-            Return New IdentifiantTiers(Me.Numero, Me.TypeTiers, Me.NumeroDetenteur)
+            Return New IdentifiantTiers(Me)
         End Function
 
 #End Region

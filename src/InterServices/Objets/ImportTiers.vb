@@ -206,7 +206,7 @@ Namespace InterServices.Objets
 
             Me._InitTypeTiers = typeTiers
 
-            Me._NumeroTiers = New IdentifiantTiers(Me._NumeroTiers.Numero, Me._InitTypeTiers)
+            If Me._NumeroTiers IsNot Nothing Then Me._NumeroTiers = New IdentifiantTiers(Me._NumeroTiers.Numero, Me._InitTypeTiers)
             Me.LoadTiers()
 
         End Sub
