@@ -20,7 +20,7 @@ Namespace GallaTor.Objets.Core
             Next
         End Sub
 
-        <Security.SecurityCritical>
+        <System.Security.SecurityCritical>
         Public Overridable Sub GetObjectData(info As SerializationInfo, context As StreamingContext) Implements ISerializable.GetObjectData
             info.AddValue(ItemsName, Me.Cast(Of Object)().ToArray())
         End Sub

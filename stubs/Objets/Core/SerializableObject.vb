@@ -21,7 +21,7 @@ Namespace GallaTor.Objets.Core
             End Using
         End Sub
 
-        <Security.SecurityCritical>
+        <System.Security.SecurityCritical>
         Public Overridable Sub GetObjectData(info As SerializationInfo, context As StreamingContext) Implements ISerializable.GetObjectData
             Using stream As New MemoryStream()
                 InternalSerializeOwnedData(New SerializationWriter(stream), context)
