@@ -24,6 +24,24 @@ Namespace Octagri
             Return New Uri(OctagriUri, "entreprise/" & Uri.EscapeDataString(externalTableId.Trim()))
         End Function
 
+        ''' <summary>Lien vers la fiche du BAF; Nothing sans identifiant.</summary>
+        Public Shared Function BuildBafUri(ByVal bafId As String) As Uri
+            If String.IsNullOrEmpty(bafId) Then Return Nothing
+            Return New Uri(OctagriUri, "baf/" & Uri.EscapeDataString(bafId.Trim()))
+        End Function
+
+        ''' <summary>Lien vers la fiche de la commande (opportunité); Nothing sans identifiant.</summary>
+        Public Shared Function BuildOpportunityUri(ByVal oppId As String) As Uri
+            If String.IsNullOrEmpty(oppId) Then Return Nothing
+            Return New Uri(OctagriUri, "opportunite/" & Uri.EscapeDataString(oppId.Trim()))
+        End Function
+
+        ''' <summary>Lien vers la fiche du lieu géographique; Nothing sans identifiant.</summary>
+        Public Shared Function BuildLieuGeographiqueUri(ByVal lgId As String) As Uri
+            If String.IsNullOrEmpty(lgId) Then Return Nothing
+            Return New Uri(OctagriUri, "lieugeographique/" & Uri.EscapeDataString(lgId.Trim()))
+        End Function
+
     End Class
 
 End Namespace
