@@ -72,7 +72,7 @@ Namespace ComptaMuse.Objets
         Private Shared Function InternalLoadAvecRemise(ByVal compta As Comptabilite, ByVal handler As EventHandler(Of DataProcessingEventArgs)) As TiersMuseCollection
             If compta Is Nothing Then Throw New ArgumentNullException("compta")
 
-            Dim worker = Data.NewInterServicesDataWorker.NewInstance
+            Dim worker = Lordaren.Data.NewInterServicesDataWorker.NewInstance
             Dim tiersCol = NewInstance()
             ' Connected before the query so the handler receives the events raised during both the
             ' query and the fill.

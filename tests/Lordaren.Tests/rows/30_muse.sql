@@ -1,4 +1,4 @@
--- MUSE rows (ledgers CAI and CAB, establishment E44) and the MUSE closing date.
+-- MUSE rows (ledger CAI, establishment '02' from 2023 and '01' before; ledger CAB, establishment E67) and the MUSE closing date.
 DELETE FROM dbo.REF_PARAM_DIVERS;
 INSERT INTO dbo.REF_PARAM_DIVERS (CdParam, DtParam) VALUES ('DT_MUSE_ARRET', '2024-12-31');
 DELETE FROM muse.MS_TIE;
@@ -7,11 +7,10 @@ INSERT INTO muse.MS_TIE (CdComptabilite, IDTIER, RASOCI, TXREMI) VALUES
     ('CAB', 'T009', 'GAEC MULLER', 7.0);
 DELETE FROM muse.MS_ENL;
 INSERT INTO muse.MS_ENL (CdComptabilite, COETAB, COCOMP, TYLIQU, EXERCI, JOLIQU, NULIQU, NUMAND, REMAND) VALUES
-    ('CAI', 'E44', 'BU', 'OR', 2024, 'RE', 12, 42, NULL),
-    ('CAI', 'E44', 'BU', 'DR', 2024, 'RE', 15, 50, 42),
-    ('CAI', 'E44', 'BU', 'DR', 2024, 'RE', 16, 51, 42),
-    ('CAI', 'E44', 'BU', 'DR', 2023, 'RE', 3, 9, 42),
-    ('ZZZ', 'E44', 'BU', 'OR', 2024, 'RE', 12, 42, NULL),
+    ('CAI', '02', 'BU', 'OR', 2024, 'RE', 12, 42, NULL),
+    ('CAI', '02', 'BU', 'DR', 2024, 'RE', 15, 50, 42),
+    ('CAI', '02', 'BU', 'DR', 2024, 'RE', 16, 51, 42),
+    ('CAI', '02', 'BU', 'DR', 2023, 'RE', 3, 9, 42),
     ('CAB', 'E67', '03', 'OR', 2007, 'RE', 1, 7, NULL),
     ('CAB', 'E67', 'BU', 'OR', 2008, 'RE', 2, 7, NULL);
 DELETE FROM muse.MS_TRG;
@@ -21,8 +20,9 @@ INSERT INTO muse.MS_TRG (CdComptabilite, IDTIGR, RASOCI, ADRES1, ADRES2, ADRES3,
      '0240000000', NULL, '123456789', '00012', '1051A', 'FR12123456789', 20240315, 'D4401', 'contact@laiterie.example');
 DELETE FROM muse.MS_PRI;
 INSERT INTO muse.MS_PRI (CdComptabilite, COETAB, COPROD, COCOMP, ORINTE, COINTE, SEINTE, OREXTE, COEXTE, SEEXTE, COGEIN, COGEEX) VALUES
-    ('CAI', 'E44', 'P1', 'BU', 'OI', '706100', 'S10', 'OE', '706200', 'S20', '411000', '411100'),
-    ('CAI', 'E44', 'P1', '03', 'OI', '706900', 'S10', 'OE', '706900', 'S20', '411000', '411100');
+    ('CAI', '02', 'P1', 'BU', 'OI', '706100', 'S10', 'OE', '706200', 'S20', '411000', '411100'),
+    ('CAI', '02', 'P1', '03', 'OI', '706900', 'S10', 'OE', '706900', 'S20', '411000', '411100'),
+    ('CAI', '01', 'P1', 'BU', 'OI', '706001', 'S10', 'OE', '706002', 'S20', '411000', '411100');
 DELETE FROM muse.MS_VAP;
 INSERT INTO muse.MS_VAP (CdComptabilite, COETAB, COPROD, SEANAL, PRANAL, DEANAL) VALUES
-    ('CAI', 'E44', 'P1', 'S2', 'PRJ2', 'D44'), ('CAI', 'E44', 'P1', 'S1', 'PRJ1', NULL), ('CAI', 'E44', 'P2', 'S1', 'PRJ9', 'D44');
+    ('CAI', '02', 'P1', 'S2', 'PRJ2', 'D44'), ('CAI', '02', 'P1', 'S1', 'PRJ1', NULL), ('CAI', '02', 'P2', 'S1', 'PRJ9', 'D44');
