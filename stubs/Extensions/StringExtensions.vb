@@ -15,5 +15,10 @@ Namespace GallaTor.Extensions
             Return value.ToString(format, CultureInfo.InvariantCulture)
         End Function
 
+        <Extension()>
+        Public Function ToCustomString(value As Integer, format As String) As String
+            Return value.ToString(format, CultureInfo.InvariantCulture)
+        End Function
+
     End Module
 End Namespace

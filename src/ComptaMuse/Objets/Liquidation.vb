@@ -45,7 +45,7 @@ Namespace ComptaMuse.Objets
 
         End Sub
 
-        <Security.SecurityCritical>
+        <System.Security.SecurityCritical>
         Public Overrides Sub GetObjectData(info As SerializationInfo, context As StreamingContext)
 
             MyBase.GetObjectData(info, context)
@@ -256,7 +256,7 @@ Namespace ComptaMuse.Objets
             MyBase.New(info, context)
         End Sub
 
-        <Security.SecurityCritical>
+        <System.Security.SecurityCritical>
         Public Overrides Sub GetObjectData(info As SerializationInfo, context As StreamingContext)
 
             MyBase.GetObjectData(info, context)
