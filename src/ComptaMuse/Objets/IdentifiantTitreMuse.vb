@@ -110,7 +110,7 @@ Namespace ComptaMuse.Objets
 
         End Sub
 
-        <Security.SecurityCritical>
+        <System.Security.SecurityCritical>
         Public Overrides Sub GetObjectData(info As SerializationInfo, context As StreamingContext)
 
             MyBase.GetObjectData(info, context)
