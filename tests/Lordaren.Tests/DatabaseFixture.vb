@@ -32,6 +32,7 @@ Public Class DatabaseFixture
         Dim services As New ServiceCollection()
         services.AddSingleton(Of IDbSettingsStore, LocalDbSettingsStore)()
         services.AddSingleton(Of Lordaren.InterServices.Objets.ITiersLoader, TiersLoaderDeTest)()
+        services.AddSingleton(Of Lordaren.Apps.GestIpg.GestIpgRuntimeSettings)()
         Dim provider = services.BuildServiceProvider()
         NewLordarenDataWorker.ConnectDIHost(provider)
         LegacyAppContext.Services = provider

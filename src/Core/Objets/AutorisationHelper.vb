@@ -16,7 +16,7 @@ Namespace Core.Objets
                 Case RegleAutorisationEntite.SelonOrganismeAppartenance
                     Return org IsNot Nothing AndAlso org.IdOrganisme = user.CdOrganisme
                 Case RegleAutorisationEntite.SelonOrganismesAutorises
-                    Return org IsNot Nothing AndAlso user.AllowedOrganismes.Contains(org.IdOrganisme)
+                    Return org IsNot Nothing AndAlso user.AllowedOrganismes.Split(";"c).Contains(org.IdOrganisme)
                 Case Else
                     Return False
             End Select
