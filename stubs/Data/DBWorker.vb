@@ -96,10 +96,11 @@ Namespace GallaTor.Data
         Public Function ExecuteNonQuery(commandType As CommandType, commandText As String, ParamArray parameters As DbParameter()) As QueryResult
             Try
                 Using connection = OpenConnection(), cmd = CreateCommand(connection, commandType, commandText, parameters)
-                    Return New QueryResult(True, cmd.ExecuteNonQuery(), Nothing)
+                    cmd.ExecuteNonQuery()
+                    Return New QueryResult(True, Nothing)
                 End Using
             Catch ex As DbException
-                Return New QueryResult(False, 0, ex.Message)
+                Return New QueryResult(False, ex.Message)
             End Try
         End Function
 
