@@ -58,6 +58,7 @@ Public Class MuseTests
                      (liq.CodeComptabilite, liq.CodeEtablissement, liq.CodeComptabiliteMuse, liq.TypeLiquidation,
                       liq.ExerciceMuse, liq.JournalLiquidation, liq.NumeroLiquidation, liq.NumeroMandat))
         Assert.Same(Cai, liq.Comptabilite)
+        Assert.Equal("02-BU-OR-2024-RE-0000012", liq.IdentiteEntiteMetier)
         Assert.Null(Liquidation.Load(Cai, "BU", "OR", 2024, "RE", 99))
 
         Dim titre = Liquidation.Load(Cai, New Annee(2024), 42)

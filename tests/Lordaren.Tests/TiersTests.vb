@@ -57,6 +57,7 @@ Public Class IdentifiantTiersTests
         Assert.StartsWith("E012345678[D1]-(", expl.UniqueId)
         Assert.Equal(Departement.Aucun, expl.ToDepartement())
         Assert.False(New IdentifiantTiers("000000000", TypeTiersEnum.Exploitant).IsValid)
+        Assert.True(New IdentifiantTiers("e012345678", TypeTiersEnum.Exploitant, "D1") = expl)
 
         Dim cheptel As New IdentifiantTiers("67123001", TypeTiersEnum.Cheptel)
         Assert.True(cheptel.IsValid)

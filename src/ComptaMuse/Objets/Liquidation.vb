@@ -91,7 +91,7 @@ Namespace ComptaMuse.Objets
         ''' </summary>
         Public Overrides ReadOnly Property IdentiteEntiteMetier As String
             Get
-                Return "{0}-{1}-{2}-{3:N4}-{4}-{5:N7}".ToFormatInvariant(Me.CodeEtablissement,
+                Return "{0}-{1}-{2}-{3:D4}-{4}-{5:D7}".ToFormatInvariant(Me.CodeEtablissement,
                                                                    Me.CodeComptabiliteMuse,
                                                                    Me.TypeLiquidation,
                                                                    Me.ExerciceMuse,

@@ -62,7 +62,7 @@ Namespace InterServices.Objets
 
             ' On ne retient que le num�ro sans �ntete 
             If Not String.IsNullOrEmpty(_Numero) And Not String.IsNullOrEmpty(_EnteteNumero) Then
-                If _Numero.StartsWith(_EnteteNumero, StringComparison.OrdinalIgnoreCase) Then _Numero = _Numero.Replace(_EnteteNumero, "")
+                If _Numero.StartsWith(_EnteteNumero, StringComparison.OrdinalIgnoreCase) Then _Numero = _Numero.Substring(_EnteteNumero.Length)
             End If
 
             If Not String.IsNullOrEmpty(numeroDetenteur) Then _NumeroDetenteur = numeroDetenteur.Trim()
