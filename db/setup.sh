@@ -1,12 +1,16 @@
 #!/usr/bin/env bash
-# Sets up the local MariaDB that stands in for SQL Server: installs it when missing, starts it on
-# 127.0.0.1:3306, creates the user lordaren and loads the scripts of this folder. Safe to run twice.
+# Sets up the local MariaDB that stands in for SQL Server: installs it and its ODBC driver ("MariaDB
+# Unicode") when missing, starts it on 127.0.0.1:3306, creates the user lordaren and loads the
+# scripts of this folder. Safe to run twice.
 set -euo pipefail
 cd "$(dirname "$0")"
-if [ ! -x /usr/sbin/mariadbd ]; then
+missing=""
+[ -x /usr/sbin/mariadbd ] || missing="mariadb-server"
+odbcinst -q -d -n "MariaDB Unicode" >/dev/null 2>&1 || missing="$missing unixodbc odbc-mariadb"
+if [ -n "$missing" ]; then
   export DEBIAN_FRONTEND=noninteractive
   apt-get update -qq
-  apt-get install -y -qq mariadb-server >/dev/null
+  apt-get install -y -qq $missing >/dev/null
 fi
 if ! mariadb-admin ping >/dev/null 2>&1; then
   mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld

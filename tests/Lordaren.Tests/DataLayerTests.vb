@@ -17,6 +17,14 @@ Public Class DataLayerTests
     End Sub
 
     <Fact>
+    Public Sub MiscOdbcDataWorker_QueriesTheLocalDatabase()
+        Dim odbc = MiscOdbcDataWorker.NewInstance()
+        odbc.ChaineConnexion = $"Driver={{MariaDB Unicode}};Server={LocalDbSettingsStore.Host};Port={LocalDbSettingsStore.Port};User=lordaren;Password=lordaren"
+        Dim table = odbc.GetDataTable(Nothing, CommandType.Text, "SELECT Nom FROM progs.AUTH_APPLICATION WHERE CodeApplication = 'FACT'")
+        Assert.Equal("Facturation", table.Rows.Cast(Of DataRow)().Single().Field(Of String)("Nom"))
+    End Sub
+
+    <Fact>
     Public Sub DataCheckers_PassAtTheirExpectedVersion()
         Assert.True(New NewEdeDataChecker().IsDatabaseVersionValid())
         Assert.True(New NewInterServicesDataChecker().IsDatabaseVersionValid())
