@@ -18,7 +18,10 @@ Public Class ComptabiliteTests
         Assert.Equal(#2000-01-01#, cab.DateDebutValidite)
         Assert.Equal(Date.MinValue, cab.DateFinValidite)
         Assert.Equal(#2030-12-31#, Comptabilite.GetComptabilite("CRA").DateFinValidite)
-        Assert.Null(Comptabilite.GetComptabilite("ZZZ"))
+        Dim missing = Comptabilite.GetComptabilite("ZZZ")
+        Assert.Null(missing)
+        Assert.True(missing = Nothing)
+        Assert.False(missing <> Nothing)
         Assert.True(Comptabilite.ComptabiliteExists("CAI"))
         Assert.False(Comptabilite.ComptabiliteExists("ZZZ"))
     End Sub

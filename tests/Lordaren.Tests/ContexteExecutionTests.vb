@@ -56,6 +56,8 @@ Public Class ContexteExecutionTests
         Assert.StartsWith("Server=srv01,1433;Database=Ede;Trusted_Connection=True", withPort)
         Dim sqlAuth = LordarenSqlServerWorker.BuildConnectionStringFromContext(New GallaTor.Common.ServerInformation("srv01", 0), "Ede", "u", "p")
         Assert.StartsWith("Server=srv01;Database=Ede;User=u;Pwd=p;Trusted_Connection=False", sqlAuth)
+        Assert.EndsWith("Encrypt=True;TrustServerCertificate=False", withPort)
+        Assert.EndsWith("Encrypt=True;TrustServerCertificate=False", sqlAuth)
         Assert.Throws(Of InvalidOperationException)(Function() LordarenSqlServerWorker.BuildConnectionStringFromContext(Nothing, "Ede"))
     End Sub
 

@@ -14,7 +14,16 @@ Public Class DataLayerTests
         Assert.NotSame(ede, NewInterServicesDataWorker.NewInstance())
         Assert.Equal("EdeNew", ede.DatabaseName)
         Assert.Equal(LocalDbSettingsStore.Port, ede.ServerPort)
+        Assert.Equal(LocalDbSettingsStore.Host, ede.ServerNameOrIp)
+        Dim bare As New WorkerDeTest() With {.ChaineConnexion = "Server=srv01;Database=Ede"}
+        Assert.Equal("srv01", bare.ServerNameOrIp)
+        Assert.Equal(0, bare.ServerPort)
     End Sub
+
+    ''' <summary>A worker on a connection string that names its server without a port.</summary>
+    Private Class WorkerDeTest
+        Inherits NewLordarenDataWorker
+    End Class
 
     <Fact>
     Public Sub MiscOdbcDataWorker_QueriesTheLocalDatabase()

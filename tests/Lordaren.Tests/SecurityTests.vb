@@ -34,8 +34,8 @@ Public Class SecurityTests
 #Region "Registered users"
 
     <Fact>
-    Public Sub User_ByIdentityPrefixAndById()
-        Dim user = RegisteredUser.GetUser(" jdup ")
+    Public Sub User_ByIdentityAndById()
+        Dim user = RegisteredUser.GetUser(" jdupont ")
         Assert.Equal(1, user.IdUser)
         Assert.Equal("JDUPONT", user.WindowsIdentity)
         Assert.Equal("CA67", user.Domaine)
@@ -45,6 +45,9 @@ Public Class SecurityTests
         Assert.True(user.Active)
         Assert.Equal(String.Empty, RegisteredUser.GetUser(2).Domaine)
         Assert.Null(RegisteredUser.GetUser("INCONNU"))
+        Assert.Null(RegisteredUser.GetUser("JDUP"))
+        Assert.Null(RegisteredUser.GetUser(""))
+        Assert.Null(RegisteredUser.GetUser(CType(Nothing, String)))
         Assert.Null(RegisteredUser.GetUser(99))
     End Sub
 

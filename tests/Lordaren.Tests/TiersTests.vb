@@ -75,7 +75,8 @@ Public Class IdentifiantTiersTests
         Assert.True(a <> New IdentifiantTiers("67123001", TypeTiersEnum.EntrepriseOctagri))
         Assert.True(a < New IdentifiantTiers("67123002", TypeTiersEnum.Cheptel))
         Assert.True(New IdentifiantTiers("9", TypeTiersEnum.Cheptel) < New IdentifiantTiers("1", TypeTiersEnum.EntrepriseOctagri))
-        Assert.False(CType(Nothing, IdentifiantTiers) = CType(Nothing, IdentifiantTiers))
+        Assert.True(CType(Nothing, IdentifiantTiers) = CType(Nothing, IdentifiantTiers))
+        Assert.False(CType(Nothing, IdentifiantTiers) <> CType(Nothing, IdentifiantTiers))
     End Sub
 
     <Fact>
@@ -93,7 +94,16 @@ Public Class IdentifiantTiersTests
         Assert.Equal(id.UniqueId, copie.UniqueId)
         Assert.Equal(0, id.CompareTo(copie))
         Assert.True(copie.IsValid)
+        Assert.Equal("X123456789", New IdentifiantAEntete().Copy().ToString())
     End Sub
+
+    ''' <summary>An Exploitant identifier with an explicit prefix of its own.</summary>
+    Private Class IdentifiantAEntete
+        Inherits IdentifiantTiers
+        Public Sub New()
+            MyBase.New("X", "123456789", TypeTiersEnum.Exploitant, "")
+        End Sub
+    End Class
 
 End Class
 
@@ -128,6 +138,9 @@ Public Class TiersTests
                      ferme.LibelleDenominationDate)
         Assert.True(t = Cheptel("67123001"))
         Assert.True(t < ferme)
+        Dim vide As New TiersDeTest(Nothing)
+        Assert.False(vide = t)
+        Assert.Equal(vide.GetHashCode(), New TiersDeTest(Nothing).GetHashCode())
         Assert.Null(Cheptel("99999999"))
     End Sub
 

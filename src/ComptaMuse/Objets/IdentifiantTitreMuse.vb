@@ -410,29 +410,29 @@ Namespace ComptaMuse.Objets
         ''' </summary>
         Public Shared Operator <(id1 As IdentifiantTitreMuse, id2 As IdentifiantTitreMuse) As Boolean
             If id1 IsNot Nothing Then
-                Return id1.CompareTo(id2) < 0
+                Return id2 IsNot Nothing AndAlso id1.CompareTo(id2) < 0
             Else
                 Return id2 IsNot Nothing
             End If
         End Operator
 
         Public Shared Operator <=(id1 As IdentifiantTitreMuse, id2 As IdentifiantTitreMuse) As Boolean
-            ' A Nothing left operand is always less or equal. A non-Nothing left with a Nothing
-            ' right throws from CompareTo, and so does the same case in the > operator below.
-            Return id1 Is Nothing OrElse id1.CompareTo(id2) <= 0
+            ' A Nothing left operand is always less or equal; a non-Nothing left with a Nothing
+            ' right is not, and is greater in the > operator below.
+            Return id1 Is Nothing OrElse (id2 IsNot Nothing AndAlso id1.CompareTo(id2) <= 0)
         End Operator
 
         Public Shared Operator >(id1 As IdentifiantTitreMuse, id2 As IdentifiantTitreMuse) As Boolean
-            Return id1 IsNot Nothing AndAlso id1.CompareTo(id2) > 0
+            Return id1 IsNot Nothing AndAlso (id2 Is Nothing OrElse id1.CompareTo(id2) > 0)
         End Operator
 
         ''' <summary>
-        ''' Nothing is greater or equal only to Nothing. A non-Nothing left with a Nothing right
-        ''' throws from CompareTo.
+        ''' Nothing is greater or equal only to Nothing, and every identifier is greater or equal
+        ''' to Nothing.
         ''' </summary>
         Public Shared Operator >=(id1 As IdentifiantTitreMuse, id2 As IdentifiantTitreMuse) As Boolean
             If id1 IsNot Nothing Then
-                Return id1.CompareTo(id2) >= 0
+                Return id2 Is Nothing OrElse id1.CompareTo(id2) >= 0
             Else
                 Return id2 Is Nothing
             End If

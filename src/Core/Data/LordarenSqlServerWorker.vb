@@ -52,9 +52,9 @@ Namespace Core.Data
             If serverInfo Is Nothing Then Throw New InvalidOperationException("Les information du serveur ne sont pas initialis�es, ce qui emp�che la connexion � une base de donn�es.")
             Dim sConnectionString As String
             If serverInfo.ServerPort > 0 Then
-                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & "," & serverInfo.ServerPort.ToString() & ";Database=" & sDatabase & ";Trusted_Connection=True;Encrypt=True;TrustServerCertificate=True"
+                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & "," & serverInfo.ServerPort.ToString() & ";Database=" & sDatabase & ";Trusted_Connection=True;Encrypt=True;TrustServerCertificate=False"
             Else
-                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & ";Database=" & sDatabase & ";Trusted_Connection=True;Encrypt=True;TrustServerCertificate=True"
+                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & ";Database=" & sDatabase & ";Trusted_Connection=True;Encrypt=True;TrustServerCertificate=False"
             End If
             Return sConnectionString
         End Function
@@ -67,9 +67,9 @@ Namespace Core.Data
             If serverInfo Is Nothing Then Throw New InvalidOperationException("Les information du serveur ne sont pas initialis�es, ce qui emp�che la connexion � une base de donn�es.")
             Dim sConnectionString As String
             If serverInfo.ServerPort > 0 Then
-                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & "," & serverInfo.ServerPort.ToString() & ";Database=" & sDatabase & ";User=" & sUser & ";Pwd=" & sPwd & ";Trusted_Connection=False;Encrypt=True;TrustServerCertificate=True"
+                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & "," & serverInfo.ServerPort.ToString() & ";Database=" & sDatabase & ";User=" & sUser & ";Pwd=" & sPwd & ";Trusted_Connection=False;Encrypt=True;TrustServerCertificate=False"
             Else
-                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & ";Database=" & sDatabase & ";User=" & sUser & ";Pwd=" & sPwd & ";Trusted_Connection=False;Encrypt=True;TrustServerCertificate=True"
+                sConnectionString = "Server=" & serverInfo.ServerNameOrIp & ";Database=" & sDatabase & ";User=" & sUser & ";Pwd=" & sPwd & ";Trusted_Connection=False;Encrypt=True;TrustServerCertificate=False"
             End If
             Return sConnectionString
         End Function
@@ -79,11 +79,11 @@ Namespace Core.Data
         ''' </summary>
         Public ReadOnly Property ServerNameOrIp() As String
             Get
-                ' Only a "host,port" value yields a host. A bare server name returns empty here.
+                ' A "host,port" value yields its host; a bare server name is returned as it is.
                 If String.IsNullOrEmpty(Serveur) Then
                     Return String.Empty
                 ElseIf Not Serveur.Contains(","c) Then
-                    Return String.Empty
+                    Return Serveur
                 Else
                     Return Serveur.Split(","c)(0)
                 End If

@@ -558,7 +558,7 @@ Public NotInheritable Class Comptabilite : Inherits NewInterServicesUpdatableDat
     Public Shared Operator =(obj1 As Comptabilite, obj2 As Comptabilite) As Boolean
 
         If obj1 Is Nothing Then
-            Return False
+            Return obj2 Is Nothing
         Else
             Return obj1.Equals(obj2)
         End If
@@ -568,7 +568,7 @@ Public NotInheritable Class Comptabilite : Inherits NewInterServicesUpdatableDat
     Public Shared Operator <>(obj1 As Comptabilite, obj2 As Comptabilite) As Boolean
 
         If obj1 Is Nothing Then
-            Return True
+            Return obj2 IsNot Nothing
         Else
             Return Not obj1.Equals(obj2)
         End If
@@ -577,25 +577,25 @@ Public NotInheritable Class Comptabilite : Inherits NewInterServicesUpdatableDat
 
     Public Shared Operator <(obj1 As Comptabilite, obj2 As Comptabilite) As Boolean
 
-        Return obj1 Is Nothing OrElse obj1.CompareTo(obj2) < 0
+        Return If(obj1 IsNot Nothing, obj2 IsNot Nothing AndAlso obj1.CompareTo(obj2) < 0, obj2 IsNot Nothing)
 
     End Operator
 
     Public Shared Operator >(obj1 As Comptabilite, obj2 As Comptabilite) As Boolean
 
-        Return If(obj1 IsNot Nothing, obj1.CompareTo(obj2) > 0, obj2 Is Nothing)
+        Return obj1 IsNot Nothing AndAlso (obj2 Is Nothing OrElse obj1.CompareTo(obj2) > 0)
 
     End Operator
 
     Public Shared Operator <=(obj1 As Comptabilite, obj2 As Comptabilite) As Boolean
 
-        Return obj1 Is Nothing OrElse (obj1.CompareTo(obj2) <= 0)
+        Return obj1 Is Nothing OrElse (obj2 IsNot Nothing AndAlso obj1.CompareTo(obj2) <= 0)
 
     End Operator
 
     Public Shared Operator >=(obj1 As Comptabilite, obj2 As Comptabilite) As Boolean
 
-        Return If(obj1 IsNot Nothing, obj1.CompareTo(obj2) >= 0, obj2 Is Nothing)
+        Return If(obj1 IsNot Nothing, obj2 Is Nothing OrElse obj1.CompareTo(obj2) >= 0, obj2 Is Nothing)
 
     End Operator
 

@@ -21,9 +21,9 @@ Namespace InterServices.Objets
         Public Sub New(ByVal numeroTiers As IdentifiantTiers)
             ArgumentNullException.ThrowIfNull(numeroTiers)
 
-            ' For Exploitant, Numero already carries the prefix, and Init strips it again. For
-            ' example, "E" + "123456789" passes "E123456789", which is stored as "123456789".
-            Me.Init(numeroTiers.EnteteNumero, numeroTiers.Numero, numeroTiers.TypeTiers, numeroTiers.NumeroDetenteur)
+            ' The number is passed without its prefix, so that any prefix, the type's default or
+            ' an explicit one, is kept once. For example, "E" + "123456789" stays "123456789".
+            Me.Init(numeroTiers.EnteteNumero, numeroTiers.NumeroSansEntete, numeroTiers.TypeTiers, numeroTiers.NumeroDetenteur)
             _DtDebutActivite = numeroTiers.DateDebutActivite
         End Sub
 
@@ -164,17 +164,16 @@ Namespace InterServices.Objets
 #Region " Ajout du support de Équals "
 
         ''' <summary>
-        ''' With these operators, Nothing never equals anything, itself included: = returns False
-        ''' and &lt;&gt; returns True. Use Is Nothing to test for null.
+        ''' With these operators, Nothing equals only Nothing.
         ''' </summary>
         Public Shared Operator =(ByVal an1 As IdentifiantTiers, ByVal an2 As IdentifiantTiers) As Boolean
-            If an1 Is Nothing Then Return False
+            If an1 Is Nothing Then Return an2 Is Nothing
             If an2 Is Nothing Then Return False
             Return Object.Equals(an1, an2)
         End Operator
 
         Public Shared Operator <>(ByVal an1 As IdentifiantTiers, ByVal an2 As IdentifiantTiers) As Boolean
-            If an1 Is Nothing Then Return True
+            If an1 Is Nothing Then Return an2 IsNot Nothing
             If an2 Is Nothing Then Return True
             Return Not (Object.Equals(an1, an2))
         End Operator

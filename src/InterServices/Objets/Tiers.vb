@@ -94,7 +94,7 @@ Namespace InterServices.Objets
             ' Identity is the tiers identifier plus the activity start date, so two rows with the
             ' same number but different start dates are different instances. GetHashCode must stay
             ' built from these same two values.
-            If Not _NumeroTiers.Equals(tierSrc.NumeroTiers) Then Return False
+            If Not Object.Equals(_NumeroTiers, tierSrc.NumeroTiers) Then Return False
             If _DtDebActivite <> tierSrc.DateDebutActivite Then Return False
 
             Return True
@@ -104,8 +104,8 @@ Namespace InterServices.Objets
         Public Overrides Function GetHashCode() As Integer
 
             ' Uses exactly the values Equals compares, so equal instances always give the same
-            ' hash.
-            Return Me.NumeroTiers.GetHashCode() Or Me.DateDebutActivite.GetHashCode
+            ' hash; an unset identifier counts as 0.
+            Return If(Me.NumeroTiers Is Nothing, 0, Me.NumeroTiers.GetHashCode()) Or Me.DateDebutActivite.GetHashCode
 
         End Function
 
@@ -1053,9 +1053,9 @@ Namespace InterServices.Objets
 
         Public Shared Operator <(ByVal obj1 As Tiers, ByVal obj2 As Tiers) As Boolean
 
-            ' A Nothing left operand gives True for any right operand, including Nothing.
+            ' A Nothing left operand gives True for any right operand but Nothing.
             ' Otherwise the order is that of CompareTo, by formatted number only.
-            If obj1 Is Nothing Then Return True
+            If obj1 Is Nothing Then Return obj2 IsNot Nothing
 
             Return obj1.CompareTo(obj2) < 0
 
@@ -1064,8 +1064,8 @@ Namespace InterServices.Objets
 
         Public Shared Operator >(ByVal obj1 As Tiers, ByVal obj2 As Tiers) As Boolean
 
-            ' A Nothing left operand gives True only when the right one is also Nothing.
-            If obj1 Is Nothing Then Return obj2 Is Nothing
+            ' A Nothing left operand always gives False.
+            If obj1 Is Nothing Then Return False
 
             Return obj1.CompareTo(obj2) > 0
 

@@ -609,10 +609,9 @@ Public NotInheritable Class RegisteredUser
 		' normalised.
 		If Not String.IsNullOrEmpty(windowsIdentity) Then windowsIdentity = windowsIdentity.Trim.ToUpperInvariant
 		For Each util As RegisteredUser In DictionaryWinUser.Values
-			' Matching is by prefix, not equality: the first cached identity that starts with the
-			' normalised argument is returned, in dictionary enumeration order. UserExists below
-			' needs the full key instead.
-			If util.WindowsIdentity.StartsWith(windowsIdentity) Then
+			' Matching is by the whole identity, trimmed as the cache keys are, as UserExists below
+			' does; a Nothing name counts as empty.
+			If util.WindowsIdentity.Trim() = windowsIdentity Then
 				Return util
 			End If
 		Next

@@ -156,10 +156,7 @@ Namespace Progs.Objets.Security
                 If LordarenApplication.ApplicationExists(_CdApplication) Then
                     Return LordarenApplication.GetApplication(_CdApplication)
                 Else
-                    ' Reading Application for a code that no longer resolves sets the stored code
-                    ' to 0, so CodeApplication, NomApplication and NomExists all see 0 from then
-                    ' on, and serialization writes 0.
-                    _CdApplication = 0
+                    ' A code that no longer resolves gives Nothing; the stored code is kept.
                     Return Nothing
                 End If
             End Get
@@ -171,8 +168,7 @@ Namespace Progs.Objets.Security
         End Property
         Public ReadOnly Property NomApplication As String
             Get
-                ' Each call to Application repeats the lookup, and may reset the code to 0 as
-                ' described there.
+                ' Each call to Application repeats the lookup.
                 If Application IsNot Nothing Then
                     Return Application.Nom
                 Else
