@@ -27,7 +27,6 @@ Public Class SiteExecutionFinder
 
         ' Dns.GetHostEntry throws SocketException when the local host name cannot be resolved.
         Dim oHostEntry As IPHostEntry = Dns.GetHostEntry(Dns.GetHostName)
-        Dim hSetSites As New HashSet(Of Hosting.SiteExecProg)
         _HSetSites.Clear()
 
         For Each adresse As IPAddress In oHostEntry.AddressList
