@@ -116,16 +116,16 @@ Public NotInheritable Class TypeDroitCollection
     Private Shared Function InternalLoad(ByVal app As LordarenApplication, ByVal handler As EventHandler(Of DataProcessingEventArgs)) As TypeDroitCollection
         ' Throws before any worker is created when app is Nothing.
         If app Is Nothing Then Throw New ArgumentNullException("app")
-        Dim dt As NewLordarenDataWorker
+        Dim dp As NewLordarenDataWorker
         Dim item As TypeDroitCollection
         Dim dtResults As DataTable
 
-        dt = NewEdeDataWorker.NewInstance
+        dp = NewEdeDataWorker.NewInstance
         item = TypeDroitCollection.NewInstance
 
-        ConnectDataProcessingEvents(item, dt, handler)
+        ConnectDataProcessingEvents(item, dp, handler)
 
-        dtResults = dt.GetDataTable(handler, CommandType.StoredProcedure, _
+        dtResults = dp.GetDataTable(handler, CommandType.StoredProcedure, _
             "progs.sp_getcol_AUTH_TYPEDROITS_CdApplication", _
             New SqlParameter("@CdApplication", app.IdApplication))
 
@@ -135,7 +135,7 @@ Public NotInheritable Class TypeDroitCollection
             item.Fill(True, dtResults)
         End If
 
-        DisconnectDataProcessingEvents(item, dt, handler)
+        DisconnectDataProcessingEvents(item, dp, handler)
 
         Return item
     End Function
@@ -146,16 +146,16 @@ Public NotInheritable Class TypeDroitCollection
     ''' </summary>
     Private Shared Function InternalLoadDispoForProfil(ByVal prof As Profil, ByVal handler As EventHandler(Of DataProcessingEventArgs)) As TypeDroitCollection
         If prof Is Nothing Then Throw New ArgumentNullException("prof")
-        Dim dt As NewLordarenDataWorker
+        Dim dp As NewLordarenDataWorker
         Dim item As TypeDroitCollection
         Dim dtResults As DataTable
 
-        dt = NewEdeDataWorker.NewInstance
+        dp = NewEdeDataWorker.NewInstance
         item = TypeDroitCollection.NewInstance
 
-        ConnectDataProcessingEvents(item, dt, handler)
+        ConnectDataProcessingEvents(item, dp, handler)
 
-        dtResults = dt.GetDataTable(handler, CommandType.StoredProcedure, _
+        dtResults = dp.GetDataTable(handler, CommandType.StoredProcedure, _
             "progs.sp_getcol_AUTH_TYPEDROITS_DisponibleProfil", _
             New SqlParameter("@CdProfil", prof.IdProfil), _
             New SqlParameter("@CdApplication", prof.CodeApplication))
@@ -166,7 +166,7 @@ Public NotInheritable Class TypeDroitCollection
             item.Fill(True, dtResults)
         End If
 
-        DisconnectDataProcessingEvents(item, dt, handler)
+        DisconnectDataProcessingEvents(item, dp, handler)
 
         Return item
     End Function
