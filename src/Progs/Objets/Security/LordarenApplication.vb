@@ -317,9 +317,8 @@ Namespace Progs.Objets.Security
 
 #Region " Read Data "
         Private Shared Function ReadData(idApplication As Integer) As DataRow
-            Dim dA = Lordaren.Data.NewEdeDataWorker.NewInstance().GetDataRow(CommandType.StoredProcedure, "progs.sp_get_AUTH_APPLICATION", _
+            Return Lordaren.Data.NewEdeDataWorker.NewInstance().GetDataRow(CommandType.StoredProcedure, "progs.sp_get_AUTH_APPLICATION", _
                                                                New SqlParameter("@IdApplication", idApplication))
-            Return dA
         End Function
 #End Region
 
