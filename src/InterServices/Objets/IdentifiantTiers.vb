@@ -484,13 +484,13 @@ Namespace InterServices.Objets
             If _Type <> TypeTiersEnum.Proprietaire Then Return Departement.Aucun
             If String.IsNullOrEmpty(_Numero) Then Return Departement.Aucun
 
-            Dim dummy As Integer
-            Dim wtWork As String
-            wtWork = _Numero.Trim()
-            If wtWork.Length = 8 Then
-                If Not Integer.TryParse(wtWork.Substring(0, 2), dummy) Then Return Departement.Aucun
-                If dummy <= 95 Then
-                    Return CType(dummy, Departement)
+            Dim numeroDepartement As Integer
+            Dim numeroTrimmed As String
+            numeroTrimmed = _Numero.Trim()
+            If numeroTrimmed.Length = 8 Then
+                If Not Integer.TryParse(numeroTrimmed.Substring(0, 2), numeroDepartement) Then Return Departement.Aucun
+                If numeroDepartement <= 95 Then
+                    Return CType(numeroDepartement, Departement)
                 Else
                     Return Departement.Aucun
                 End If
