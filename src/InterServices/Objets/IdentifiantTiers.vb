@@ -365,13 +365,13 @@ Namespace InterServices.Objets
                 ' Si on arrive l� on peut n'avoir que des types de tiers Exploitant, Soci�t� ou Inconnu
                 Select Case _Type
                     Case TypeTiersEnum.Exploitant
-                        Dim dummyNumber As Long
-                        If Not Long.TryParse(_Numero, dummyNumber) Then
+                        Dim valeurNumero As Long
+                        If Not Long.TryParse(_Numero, valeurNumero) Then
                             Return False
                         End If
 
                         ' Seul le label "E" est support� en tant qu'ent�te va�e
-                        If _EnteteNumero <> "E" Or String.IsNullOrEmpty(_Numero) Or dummyNumber = 0 Or _Numero.Trim.Length <> 9 Then
+                        If _EnteteNumero <> "E" Or String.IsNullOrEmpty(_Numero) Or valeurNumero = 0 Or _Numero.Trim.Length <> 9 Then
                             Return False
                         Else
                             Return True
@@ -421,9 +421,9 @@ Namespace InterServices.Objets
                 ' becomes "FR 12 345 678".
                 If Me.IsValid Then
                     If _EnteteNumero = "FR" And (_Type = TypeTiersEnum.SCI Or _Type = TypeTiersEnum.Proprietaire) Then
-                        Dim dummyNumber As Integer
-                        If Integer.TryParse(_Numero, dummyNumber) Then
-                            Return "{0} {1}".ToFormatInvariant(_EnteteNumero, dummyNumber.ToCustomString("00 000 000").Trim())
+                        Dim valeurNumero As Integer
+                        If Integer.TryParse(_Numero, valeurNumero) Then
+                            Return "{0} {1}".ToFormatInvariant(_EnteteNumero, valeurNumero.ToCustomString("00 000 000").Trim())
                         Else
                             Return "{0} {1}".ToFormatInvariant(_EnteteNumero, _Numero.Substring(2).Trim())
                         End If
