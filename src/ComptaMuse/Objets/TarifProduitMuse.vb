@@ -14,7 +14,7 @@ Public NotInheritable Class TarifProduitMuse
                  montantHT As Decimal, _
                  montantTTC As Decimal, _
                  dtFin As Integer, _
-                 dtLimiteUilisation As Integer)
+                 dtLimiteUtilisation As Integer)
     _DateDebut = dtDebut.ToOracleDateOnly(True)
     _MontantHT = montantHT
     _MontantTTC = montantTTC
@@ -22,7 +22,7 @@ Public NotInheritable Class TarifProduitMuse
     ' before dtFin, so a range ending on the first of a month stops on the last day of the
     ' previous month.
     _DateFin = If(dtFin = 0, _
-                  dtLimiteUilisation.ToOracleDateOnly(True), _
+                  dtLimiteUtilisation.ToOracleDateOnly(True), _
                   dtFin.ToOracleDateOnly(True).AddDays(-1))
   End Sub
 
