@@ -98,7 +98,7 @@ Namespace ComptaMuse.Objets
             _TypeLiquidation = typeLiquidation
             _Exercice = exercice
             _CodeComptabiliteMuse = codeComptabilite
-            _JounalLiquidation = journLiquidation
+            _JournalLiquidation = journLiquidation
             _NumeroLiquidation = numLiquidation
             _NumeroMandat = numMandat
 
@@ -139,7 +139,7 @@ Namespace ComptaMuse.Objets
             writer.WriteOptimized(_NumeroMandat)
 
             writer.WriteOptimized(_CodeEtablissement)
-            writer.WriteOptimized(_JounalLiquidation)
+            writer.WriteOptimized(_JournalLiquidation)
             writer.WriteOptimized(_NumeroLiquidation)
 
         End Sub
@@ -161,7 +161,7 @@ Namespace ComptaMuse.Objets
                 _CodeComptabiliteMuse = .ReadOptimizedString()
                 _NumeroMandat = .ReadOptimizedInt32()
                 _CodeEtablissement = .ReadOptimizedString()
-                _JounalLiquidation = .ReadOptimizedString()
+                _JournalLiquidation = .ReadOptimizedString()
                 _NumeroLiquidation = .ReadOptimizedInt32()
             End With
 
@@ -361,7 +361,7 @@ Namespace ComptaMuse.Objets
 
         Public ReadOnly Property JournalLiquidation As String
             Get
-                Return _JounalLiquidation
+                Return _JournalLiquidation
             End Get
         End Property
 
@@ -447,7 +447,7 @@ Namespace ComptaMuse.Objets
                 _CodeComptabiliteMuse As String,
                 _NumeroMandat As Integer,
                 _CodeEtablissement As String,
-                _JounalLiquidation As String,
+                _JournalLiquidation As String,
                 _NumeroLiquidation As Integer
 
     End Class
