@@ -213,10 +213,10 @@ Namespace ComptaMuse.Objets
         Public ReadOnly Property Libelle As String
             Get
 
-                Dim q = Me.Comptabilite
+                Dim cpta = Me.Comptabilite
 
-                If q IsNot Nothing Then
-                    Return "{0}-{1}-{2}-{3}-{4}-{5}".ToFormatInvariant(q.IdComptabilite,
+                If cpta IsNot Nothing Then
+                    Return "{0}-{1}-{2}-{3}-{4}-{5}".ToFormatInvariant(cpta.IdComptabilite,
                                                                        _CodeEtablissement,
                                                                        _CodeComptabiliteMuse,
                                                                        _TypeLiquidation,
