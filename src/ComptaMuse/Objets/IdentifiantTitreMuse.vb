@@ -133,7 +133,7 @@ Namespace ComptaMuse.Objets
 
             ' Exercice is written as an object, not through an optimized writer, so it is read
             ' back with ReadObject and a cast.
-            writer.WriteObject(CObj(_Exercice))
+            writer.WriteObject(_Exercice)
 
             writer.WriteOptimized(_CodeComptabiliteMuse)
             writer.WriteOptimized(_NumeroMandat)
