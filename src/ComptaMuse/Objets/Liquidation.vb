@@ -204,16 +204,16 @@ Namespace ComptaMuse.Objets
         ''' <summary>
         ''' Reads data from persistent store.
         ''' </summary>
-        Private Shared Function ReadData(codeCompta As String, codeEtablissement As String, codecomptabilite As String, typLiquidation As String, exercice As Integer, jourLiquidation As String, numLiquidation As Integer) As DataRow
+        Private Shared Function ReadData(codeCompta As String, codeEtablissement As String, codeComptabiliteMuse As String, typLiquidation As String, exercice As Integer, journalLiquidation As String, numLiquidation As Integer) As DataRow
 
             ' Read data from specified key
             Return Lordaren.Data.NewInterServicesDataWorker.NewInstance().GetDataRow(CommandType.StoredProcedure, "muse.sp_get_MS_ENL_Pk",
                         New SqlParameter("@CdComptabilite", codeCompta),
                         New SqlParameter("@COETAB", codeEtablissement),
-                        New SqlParameter("@COCOMP", codecomptabilite),
+                        New SqlParameter("@COCOMP", codeComptabiliteMuse),
                          New SqlParameter("@TYLIQU", typLiquidation),
                          New SqlParameter("@EXERCI", exercice),
-                        New SqlParameter("@JOLIQU", jourLiquidation),
+                        New SqlParameter("@JOLIQU", journalLiquidation),
                          New SqlParameter("@NULIQU", numLiquidation))
 
         End Function
