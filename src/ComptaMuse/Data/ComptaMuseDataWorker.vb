@@ -120,7 +120,7 @@ Namespace ComptaMuse.Data
 				If (_DicInstance.ContainsKey(typeCompta) = False OrElse _DicInstance(typeCompta) Is Nothing) Then
 
 					Dim connectionString As String
-					Dim databaseInfo As String
+					Dim schema As String
 
 					Select Case typeCompta
 
@@ -147,11 +147,11 @@ Namespace ComptaMuse.Data
 								"bacmre44")
 							connectionString &= "User Id=muse42_VISUAL;Password=YOUR_PASSWORD;"
 
-							databaseInfo = "muse42"
+							schema = "muse42"
 
 							_DicInstance.Add(
 								typeCompta,
-								New ComptaMuseDataWorker(connectionString, "bacmre44", databaseInfo))
+								New ComptaMuseDataWorker(connectionString, "bacmre44", schema))
 
 
 						Case TypeComptaMuse.CraArchive
