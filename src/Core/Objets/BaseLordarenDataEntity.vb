@@ -122,9 +122,9 @@ Namespace Core.Objets
                 Return Organisme.GetOrganisme(Me._CdOrganisme)
             End Get
             Set(ByVal value As Organisme)
-                Dim tmp As String = If(value Is Nothing, String.Empty, value.IdOrganisme)
+                Dim cdOrganisme As String = If(value Is Nothing, String.Empty, value.IdOrganisme)
                 ' Setting the same organisation is a no-op and raises no change notifications.
-                If Object.Equals(Me._CdOrganisme, tmp) Then Return
+                If Object.Equals(Me._CdOrganisme, cdOrganisme) Then Return
 
                 OnPropertyChanging(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong), NameOf(CodeComptabilite), NameOf(Comptabilite)})
                 ' The accounting code follows the organisation, so clearing the organisation
@@ -154,13 +154,13 @@ Namespace Core.Objets
                 OnPropertyChanging(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong), NameOf(CodeComptabilite), NameOf(Comptabilite)})
                 ' A code that resolves to no organisation is stored as empty, and the accounting
                 ' code is cleared with it.
-                Dim tmp As Organisme = Organisme.GetOrganisme(value)
-                If tmp Is Nothing Then
+                Dim org As Organisme = Organisme.GetOrganisme(value)
+                If org Is Nothing Then
                     Me._CdOrganisme = String.Empty
                     Me._CdComptabilite = String.Empty
                 Else
-                    Me._CdOrganisme = tmp.IdOrganisme
-                    Me._CdComptabilite = tmp.CodeComptabilite
+                    Me._CdOrganisme = org.IdOrganisme
+                    Me._CdComptabilite = org.CodeComptabilite
                 End If
                 OnPropertyChanged(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong), NameOf(CodeComptabilite), NameOf(Comptabilite)})
 

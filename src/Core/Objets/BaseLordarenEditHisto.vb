@@ -119,9 +119,9 @@ Namespace Core.Objets
                 Return Organisme.GetOrganisme(Me._CdOrganisme)
             End Get
             Set(ByVal value As Organisme)
-                Dim tmp As String = If(value Is Nothing, String.Empty, value.IdOrganisme)
+                Dim cdOrganisme As String = If(value Is Nothing, String.Empty, value.IdOrganisme)
                 ' Same organisation id: no-op, with no notifications.
-                If Object.Equals(Me._CdOrganisme, tmp) Then Return
+                If Object.Equals(Me._CdOrganisme, cdOrganisme) Then Return
 
                 OnPropertyChanging(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong)})
                 Me._CdOrganisme = If(value Is Nothing, String.Empty, value.IdOrganisme)
@@ -141,8 +141,8 @@ Namespace Core.Objets
 
                 OnPropertyChanging(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong)})
                 ' An unknown code is stored as empty.
-                Dim tmp As Organisme = Organisme.GetOrganisme(value)
-                Me._CdOrganisme = If(tmp Is Nothing, String.Empty, tmp.IdOrganisme)
+                Dim org As Organisme = Organisme.GetOrganisme(value)
+                Me._CdOrganisme = If(org Is Nothing, String.Empty, org.IdOrganisme)
                 OnPropertyChanged(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong)})
 
                 MajOrganisme()

@@ -145,9 +145,9 @@ Namespace Core.Objets
                 Return Organisme.GetOrganisme(Me._CdOrganisme)
             End Get
             Set(ByVal value As Organisme)
-                Dim tmp As String = If(value Is Nothing, String.Empty, value.IdOrganisme)
+                Dim cdOrganisme As String = If(value Is Nothing, String.Empty, value.IdOrganisme)
                 ' No-op without notifications when the id is unchanged.
-                If Object.Equals(Me._CdOrganisme, tmp) Then Return
+                If Object.Equals(Me._CdOrganisme, cdOrganisme) Then Return
 
                 ' Both codes change together, so the notifications cover the accounting properties
                 ' too.
@@ -177,13 +177,13 @@ Namespace Core.Objets
 
                 OnPropertyChanging(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong), NameOf(CodeComptabilite), NameOf(Comptabilite)})
                 ' An unresolved code leaves both codes empty.
-                Dim tmp As Organisme = Organisme.GetOrganisme(value)
-                If tmp Is Nothing Then
+                Dim org As Organisme = Organisme.GetOrganisme(value)
+                If org Is Nothing Then
                     Me._CdOrganisme = String.Empty
                     Me._CdComptabilite = String.Empty
                 Else
-                    Me._CdOrganisme = tmp.IdOrganisme
-                    Me._CdComptabilite = tmp.CodeComptabilite
+                    Me._CdOrganisme = org.IdOrganisme
+                    Me._CdComptabilite = org.CodeComptabilite
                 End If
                 OnPropertyChanged(New String() {NameOf(CodeOrganisme), NameOf(Organisme), NameOf(LibelleOrganismeNomCourt), NameOf(LibelleOrganismeNomLong), NameOf(CodeComptabilite), NameOf(Comptabilite)})
 
