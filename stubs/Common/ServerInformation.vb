@@ -10,7 +10,7 @@ Namespace GallaTor.Common
         Public Sub New(serverNameOrIp As String, port As Integer, useSsl As Boolean, userName As String, password As String)
             Me.ServerNameOrIp = serverNameOrIp
             ServerPort = port
-            UseSSL = useSsl
+            Me.UseSSL = useSsl
             Me.UserName = userName
             Me.Password = password
         End Sub
