@@ -10,7 +10,7 @@ Imports Lordaren.Progs.Objets.Security
 Imports Microsoft.Extensions.DependencyInjection
 
 ''' <summary>
-''' A host's part, then a handful of the library's jobs on the sample of sample.sql.
+''' A host's part, then a handful of look-ups through the library on the sample of sample.sql.
 ''' </summary>
 Module Program
 

@@ -1,7 +1,7 @@
 ' Stand-in for the framework's GallaTor.Update.BaseUpdateChecker: at start-up, compares the program
 ' published in the source (publication) folder with the installed one and, when the published one
 ' is newer, closes the splash and runs the update program of that folder with its config file and
-' the patterns of the files the update leaves out. Its own callers are not in this slice, so it
+' the patterns of the files the update leaves out. Its own callers are not in this project, so it
 ' offers one public check, CheckForUpdate.
 Imports System.IO.Abstractions
 Imports GallaTor.UI.Core

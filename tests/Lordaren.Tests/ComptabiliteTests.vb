@@ -107,7 +107,7 @@ Public Class ComptabiliteTests
         Assert.Null(InDatabase("TS3"))
     End Sub
 
-#Disable Warning BC40000 ' SetLastSync is obsolete, and still a job of the class
+#Disable Warning BC40000 ' SetLastSync is obsolete, yet the class still offers it
     <Fact>
     Public Sub LastSync_SetAndReadPerLedger()
         Dim cai = Comptabilite.GetComptabilite("CAI")
