@@ -14,7 +14,7 @@ Namespace Progs.Objets.Security
 ''' </summary>
 Public Class SiteExecutionFinder
 
-    Private ReadOnly _HSetSites = New HashSet(Of Hosting.SiteExecProg)
+    Private ReadOnly _HSetSites As New HashSet(Of Hosting.SiteExecProg)
 
     Public Function GiveSite() As Hosting.SiteExecProg
         Dim lRange1 As IPAddressRange = IPAddressRange.Parse("10.67.0.0/19")
@@ -44,17 +44,17 @@ Public Class SiteExecutionFinder
 
         ' When several sites match, this order decides: Montmoreau first and Chambre86 last, with
         ' Cra only after CA67 and Caia. With no match the result is NotDefini.
-        If _HSetSites.contains(Hosting.SiteExecProg.Montmoreau) Then
+        If _HSetSites.Contains(Hosting.SiteExecProg.Montmoreau) Then
             Return Hosting.SiteExecProg.Montmoreau
-        ElseIf _HSetSites.contains(Hosting.SiteExecProg.Gourville) Then
+        ElseIf _HSetSites.Contains(Hosting.SiteExecProg.Gourville) Then
             Return Hosting.SiteExecProg.Gourville
-        ElseIf _HSetSites.contains(Hosting.SiteExecProg.CA67) Then
+        ElseIf _HSetSites.Contains(Hosting.SiteExecProg.CA67) Then
             Return Hosting.SiteExecProg.CA67
-        ElseIf _HSetSites.contains(Hosting.SiteExecProg.Caia) Then
+        ElseIf _HSetSites.Contains(Hosting.SiteExecProg.Caia) Then
             Return Hosting.SiteExecProg.Caia
-        ElseIf _HSetSites.contains(Hosting.SiteExecProg.Cra) Then
+        ElseIf _HSetSites.Contains(Hosting.SiteExecProg.Cra) Then
             Return Hosting.SiteExecProg.Cra
-        ElseIf _HSetSites.contains(Hosting.SiteExecProg.Chambre86) Then
+        ElseIf _HSetSites.Contains(Hosting.SiteExecProg.Chambre86) Then
             Return Hosting.SiteExecProg.Chambre86
         Else
             Return Hosting.SiteExecProg.NotDefini
