@@ -375,9 +375,9 @@ Namespace Progs.Objets.Security
         End Function
 
         Public Shared Function NewInstance(queryResult As IEnumerable(Of LordarenApplication)) As LordarenApplicationCollection
-            Dim appAlkCol = NewInstance()
-            appAlkCol.InitializeCollection(queryResult)
-            Return appAlkCol
+            Dim col = NewInstance()
+            col.InitializeCollection(queryResult)
+            Return col
         End Function
 
         Public Shared Function Load() As LordarenApplicationCollection
@@ -397,18 +397,18 @@ Namespace Progs.Objets.Security
         Private Shared Function InternalLoad(Optional handler As EventHandler(Of GallaTor.Data.DataProcessingEventArgs) = Nothing) As LordarenApplicationCollection
             Dim cdw = Lordaren.Data.NewEdeDataWorker.NewInstance()
 
-            Dim appAlkCol = NewInstance()
-            ConnectDataProcessingEvents(appAlkCol, cdw, handler)
+            Dim col = NewInstance()
+            ConnectDataProcessingEvents(col, cdw, handler)
 
             Dim dt = cdw.GetDataTable(handler, CommandType.StoredProcedure, "progs.sp_getcol_AUTH_APPLICATION")
             If (dt Is Nothing) Then
-                appAlkCol = Nothing
+                col = Nothing
             Else
-                Call appAlkCol.Fill(True, dt)
+                Call col.Fill(True, dt)
             End If
 
-            DisconnectDataProcessingEvents(appAlkCol, cdw, handler)
-            Return appAlkCol
+            DisconnectDataProcessingEvents(col, cdw, handler)
+            Return col
         End Function
 #End Region
     End Class
