@@ -365,7 +365,7 @@ Public NotInheritable Class Comptabilite : Inherits NewInterServicesUpdatableDat
         Dim key = Me.BuildOptionKey(dt)
         ' OptionsDictionary is shared by every instance, so the key must include the ledger id as
         ' well as the day.
-        If Me.OptionsDictionary.TryGetValue(key, options) Then
+        If OptionsDictionary.TryGetValue(key, options) Then
             Return options
         Else
             ' On a cache miss the options for this ledger and day are read once and then kept
@@ -377,7 +377,7 @@ Public NotInheritable Class Comptabilite : Inherits NewInterServicesUpdatableDat
                 Throw New InvalidOperationException("Une erreur s'est produite dans le chargement des options de la comptabilit� '{0}'.".ToFormatInvariant(Me.IdComptabilite))
             End If
             options = New OptionsComptabilite(col)
-            Me.OptionsDictionary.Add(key, options)
+            OptionsDictionary.Add(key, options)
             Return options
         End If
 
