@@ -228,8 +228,7 @@ Public NotInheritable Class RegisteredUser
 			Return _Active
 		End Get
 		Set(value As Boolean)
-			' Change notifications are raised only when the value differs. The comparison is
-			' case-sensitive, so setting the same text in another case still raises them.
+			' Change notifications are raised only when the value differs.
 			If Not Equals(_Active, value) Then
 				OnPropertyChanging(NameOf(Active))
 				_Active = value
